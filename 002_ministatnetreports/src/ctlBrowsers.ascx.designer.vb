@@ -1,0 +1,42 @@
+Option Strict On
+Option Explicit On
+
+
+Partial Public Class ctlBrowsers
+
+    '''<summary>
+    '''toggle control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents toggle As Global.System.Web.UI.WebControls.ImageButton
+
+    '''<summary>
+    '''dg control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents dg As Global.System.Web.UI.WebControls.DataGrid
+
+    '''<summary>
+    '''dgon control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents dgon As Global.System.Web.UI.WebControls.ImageButton
+
+    '''<summary>
+    '''graphon control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents graphon As Global.System.Web.UI.WebControls.ImageButton
+End Class

@@ -1,0 +1,29 @@
+Imports Microsoft.VisualBasic
+
+''' <summary>
+''' Plain field holder; every string field defaults to empty except SiteKey.
+''' </summary>
+Public Class MiniPageHit
+	Public IdKey as Integer = 0
+	''' <summary>
+	''' The integer literal is converted to String, so this starts as the text "0", not empty.
+	''' </summary>
+	Public SiteKey as String = 0
+	Public RawUrl As String = ""
+	Public RequestType As String = ""
+    Public UrlReferrer As String = ""
+    Public DomainReferrer As String = ""
+    Public UserHostAddress As String = ""
+    Public Platform As String = ""
+    Public ServerName As String = ""
+    Public Language As String = ""
+	Public IsHTTPS As String = ""
+    Public Browser As String = ""
+    Public BrowserCrawler As String = ""
+    Public MajorVersion As String = ""
+    Public MinorVersion As String = ""
+    Public BrowserType As String = ""
+    Public SearchStr As String = ""	
+    Public DateEntered As String = ""
+    Public IgnoreFilters As Boolean = False
+End Class

@@ -1,0 +1,29 @@
+Public Class PageHit
+	Public IdKey As Integer = 0
+	''' <summary>
+	''' Converting integer zero makes a new hit's site key the text "0", not an empty string.
+	''' </summary>
+	Public SiteKey As String = CType(0, String)
+	Public RawUrl As String = ""
+	Public RequestType As String = ""
+	Public UrlReferrer As String = ""
+	Public DomainReferrer As String = ""
+	Public UserHostAddress As String = ""
+	Public Platform As String = ""
+	Public ServerName As String = ""
+	Public Language As String = ""
+	''' <summary>
+	''' Held as text, not Boolean, like the other request fields.
+	''' </summary>
+	Public IsHTTPS As String = ""
+	Public Browser As String = ""
+	Public BrowserCrawler As String = ""
+	Public MajorVersion As String = ""
+	Public MinorVersion As String = ""
+	Public BrowserType As String = ""
+	Public SearchStr As String = ""
+	Public DateEntered As String = ""
+
+	Public IgnoreFilters As Boolean = False
+
+End Class
