@@ -53,7 +53,7 @@ Partial Class ctlBrowsers
 
     Private Sub BindData()
         Dim myTrackData As New TrackData
-        Dim myDS As DataSet
+        Dim myDS As Data.OleDb.OleDbDataReader
 
         Try
             'this should create the graph for this specific element

@@ -53,7 +53,7 @@ Partial Class ctlHits
 
     Private Sub BindData()
         Dim myTrackData As New TrackData
-        Dim myDS As DataSet
+        Dim myDS As Data.OleDb.OleDbDataReader
 
         ' Unlike the browser and referrer controls, this draws a weekly bar chart instead of a pie
         ' chart.

@@ -15,7 +15,7 @@ Module utility
     ''' Physical error-log path: the application root plus the "ministatnet.errorpath" app setting.
     ''' </summary>
     Public Function GetErrorPath() As String
-        Dim sFinalPath As String = GetRootPath() + Configuration.ConfigurationSettings.AppSettings("ministatnet.errorpath")
+        Dim sFinalPath As String = GetRootPath() + System.Configuration.ConfigurationSettings.AppSettings("ministatnet.errorpath")
         ' MapPath("~/") ends with a backslash, so a configured path that also starts with one
         ' would double it. Example: "C:\site\" + "\logs\err.txt" gives "C:\site\\logs\err.txt",
         ' which becomes "C:\site\logs\err.txt". Every doubled pair in the string is collapsed, not

@@ -1,0 +1,1 @@
+<%@ Application Inherits="ministatnet_reports.Global" %>
