@@ -57,8 +57,8 @@ Module utility
                                     values = parsestrs(j)
                                     Dim datalist() As String = values.Split("&")
                                     For k As Integer = (0) To (datalist.Length - 1)
-                                        If InStr(datalist(k), "ask", CompareMethod.Binary) = 1 Then
-                                            values = datalist(k).Remove(0, 3)
+                                        If InStr(datalist(k), "ask=", CompareMethod.Binary) = 1 Then
+                                            values = datalist(k).Remove(0, 4)
                                             values = HttpUtility.UrlDecode(values)
                                             values = LCase(values)
                                             Return ("'" & CStr(values).Replace("'", "''") & "'")

@@ -144,11 +144,9 @@ Module utility
                                 If Convert.ToBoolean(InStr(sTest(a), "ask")) Then
                                     Dim sTest2() As String = sTest(a).Split("&"c)
                                     For b As Integer = 0 To sTest2.Length - 1
-                                        If InStr(sTest2(b), "ask") = 1 Then
-                                            ' Removes exactly the three letters "ask". Any
-                                            ' character after them, such as "=", stays in the
-                                            ' returned text.
-                                            Dim sData As String = sTest2(b).Remove(0, 3)
+                                        If InStr(sTest2(b), "ask=") = 1 Then
+                                            ' The 4 is the length of "ask=".
+                                            Dim sData As String = sTest2(b).Remove(0, 4)
                                             sData = HttpUtility.UrlDecode(sData)
                                             sData = LCase(sData)
                                             Return sData.ToString
