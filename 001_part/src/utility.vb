@@ -106,7 +106,7 @@ Module utility
                                     Dim datalist() As String = values.Split("&")
                                     For k As Integer = (0) To (datalist.Length - 1)
                                         If InStr(datalist(k), "query=", CompareMethod.Binary) = 1 Then
-                                            values = datalist(k).Remove(0, 7)
+                                            values = datalist(k).Remove(0, 6)
                                             values = HttpUtility.UrlDecode(values)
                                             values = LCase(values)
                                             Return ("'" & CStr(values).Replace("'", "''") & "'")

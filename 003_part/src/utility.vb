@@ -205,7 +205,7 @@ Module utility
                                     Dim sTest2() As String = sTest(a).Split("&"c)
                                     For b As Integer = 0 To sTest2.Length - 1
                                         If InStr(sTest2(b), "query=") = 1 Then
-                                            Dim sData As String = sTest2(b).Remove(0, 7)
+                                            Dim sData As String = sTest2(b).Remove(0, 6)
                                             sData = HttpUtility.UrlDecode(sData)
                                             sData = LCase(sData)
                                             Return sData.ToString

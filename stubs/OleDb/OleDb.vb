@@ -21,15 +21,11 @@ Namespace Global.System.Data.OleDb
     Public Class OleDbConnection
         Implements IDisposable
 
-        Friend Inner As SqliteConnection
+        Friend ReadOnly Inner As New SqliteConnection()
+        Private ReadOnly ConnectionString As String
 
         Public Sub New(ByVal connectionString As String)
-            Dim file As String = Setting(connectionString, "Data Source")
-            If file Is Nothing Then
-                file = Path.Combine(Setting(connectionString, "server"), Setting(connectionString, "database") & ".db")
-            End If
-            file = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, file)
-            Inner = New SqliteConnection("Data Source=" & file & ";FailIfMissing=True")
+            Me.ConnectionString = connectionString
         End Sub
 
         Private Shared Function Setting(ByVal cs As String, ByVal key As String) As String
@@ -44,6 +40,11 @@ Namespace Global.System.Data.OleDb
         End Property
 
         Public Sub Open()
+            Dim file As String = Setting(ConnectionString, "Data Source")
+            If file Is Nothing Then
+                file = Path.Combine(Setting(ConnectionString, "server"), Setting(ConnectionString, "database") & ".db")
+            End If
+            Inner.ConnectionString = "Data Source=" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, file) & ";FailIfMissing=True"
             Inner.Open()
         End Sub
 
