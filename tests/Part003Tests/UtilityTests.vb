@@ -70,7 +70,8 @@ Public Class UtilityTests
 
     <Fact>
     Public Sub ErrorCatch_AppendsOneTabSeparatedLineOnlyWhenAsked()
-        Dim log As String = NewRequestFolder() & "errors.log"
+        Dim folder As String = NewRequestFolder()
+        Dim log As String = folder & "errors.log"
 
         ErrorCatch("source", "not logged", False)
         Assert.False(File.Exists(log))
@@ -82,6 +83,7 @@ Public Class UtilityTests
         Dim fields() As String = lines(1).Split(ControlChars.Tab)
         Assert.Equal(New String() {"ministat", "second", "message two"}, fields.Skip(1).ToArray())
         Assert.True(DateTime.TryParse(fields(0), New DateTime()))
+        Directory.Delete(folder, True)
     End Sub
 
 End Class

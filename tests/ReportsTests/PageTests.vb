@@ -58,6 +58,7 @@ Public Class SiteServer
     Public Sub Dispose() Implements IDisposable.Dispose
         Process.Start("kill", "-TERM " & Script.Id).WaitForExit()
         Script.WaitForExit()
+        Directory.Delete(Folder, True)
     End Sub
 End Class
 

@@ -11,6 +11,7 @@ Imports Xunit
 ''' settings the site's web.config gives, as the host would set them up.
 ''' </summary>
 Public Class TrackDataTests
+    Implements IDisposable
 
     Private ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName()) & "/"
     Private ReadOnly Database As String = Folder & "ministatnet.db"
@@ -31,6 +32,10 @@ Public Class TrackDataTests
         settings("ministatnet.SqlDatabase") = "ministatnet"
         settings("ministatnet.LogErrors") = "true"
         settings("ministatnet.errorpath") = "errors.log"
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(Folder, True)
     End Sub
 
     <Theory>
