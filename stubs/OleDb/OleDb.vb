@@ -164,10 +164,6 @@ Namespace Global.System.Data.OleDb
             End Get
         End Property
 
-        Public Sub Close()
-            Inner.Close()
-        End Sub
-
         Public Function GetEnumerator() As Collections.IEnumerator Implements Collections.IEnumerable.GetEnumerator
             Return New DbEnumerator(Inner, True)
         End Function
