@@ -1,4 +1,4 @@
-<%@ Control Inherits="ministatnet_reports.ctlBrowsers" %>
+<%@ Control AutoEventWireup="false" Inherits="ministatnet_reports.ctlBrowsers" %>
 <h2>Browsers</h2>
 <asp:ImageButton id="dgon" runat="server" AlternateText="Table" />
 <asp:ImageButton id="graphon" runat="server" AlternateText="Chart" />

@@ -1,4 +1,4 @@
-<%@ Control Inherits="ministatnet_reports.ctlDomainReferrers" %>
+<%@ Control AutoEventWireup="false" Inherits="ministatnet_reports.ctlDomainReferrers" %>
 <h2>Referring domains</h2>
 <asp:ImageButton id="dgon" runat="server" AlternateText="Table" />
 <asp:ImageButton id="graphon" runat="server" AlternateText="Chart" />

@@ -1,4 +1,4 @@
-<%@ Control Inherits="ministatnet_reports.ctlHits" %>
+<%@ Control AutoEventWireup="false" Inherits="ministatnet_reports.ctlHits" %>
 <h2>Daily hits</h2>
 <asp:ImageButton id="dgon" runat="server" AlternateText="Table" />
 <asp:ImageButton id="graphon" runat="server" AlternateText="Chart" />

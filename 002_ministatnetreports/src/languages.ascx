@@ -1,4 +1,4 @@
-<%@ Control Inherits="ministatnet_reports.ctlLanguages" %>
+<%@ Control AutoEventWireup="false" Inherits="ministatnet_reports.ctlLanguages" %>
 <h2>Languages</h2>
 <asp:ImageButton id="dgon" runat="server" AlternateText="Table" />
 <asp:ImageButton id="graphon" runat="server" AlternateText="Chart" />

@@ -1,4 +1,4 @@
-<%@ Control Inherits="ministatnet_reports.ctlPlatforms" %>
+<%@ Control AutoEventWireup="false" Inherits="ministatnet_reports.ctlPlatforms" %>
 <h2>Platforms</h2>
 <asp:ImageButton id="dgon" runat="server" AlternateText="Table" />
 <asp:ImageButton id="graphon" runat="server" AlternateText="Chart" />

@@ -1,4 +1,4 @@
-<%@ Control Inherits="ministatnet_reports.ctlRecentVisitors" %>
+<%@ Control AutoEventWireup="false" Inherits="ministatnet_reports.ctlRecentVisitors" %>
 <h2>Recent visitors</h2>
 <asp:DataList id="dl" runat="server">
 <ItemTemplate>

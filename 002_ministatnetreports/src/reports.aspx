@@ -1,4 +1,4 @@
-<%@ Page Inherits="ministatnet_reports.reports" %>
+<%@ Page AutoEventWireup="false" Inherits="ministatnet_reports.reports" %>
 <%@ Register TagPrefix="ms" TagName="totals" Src="totals.ascx" %>
 <%@ Register TagPrefix="ms" TagName="browsers" Src="ctlBrowsers.ascx" %>
 <%@ Register TagPrefix="ms" TagName="searchstrings" Src="search-strings.ascx" %>

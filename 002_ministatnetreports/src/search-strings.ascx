@@ -1,4 +1,4 @@
-<%@ Control Inherits="ministatnet_reports.ctlSearchStrings" %>
+<%@ Control AutoEventWireup="false" Inherits="ministatnet_reports.ctlSearchStrings" %>
 <h2>Search strings</h2>
 <asp:ImageButton id="dgon" runat="server" AlternateText="Table" />
 <asp:ImageButton id="graphon" runat="server" AlternateText="Chart" />

@@ -1,4 +1,4 @@
-<%@ Control Inherits="ministatnet_reports.ctlTotals" %>
+<%@ Control AutoEventWireup="false" Inherits="ministatnet_reports.ctlTotals" %>
 <h2>Totals</h2>
 <p>Hits: <asp:Label id="hits" runat="server" /> since <asp:Label id="since" runat="server" /></p>
 <p>Unique visitors: <asp:Label id="unique" runat="server" /></p>

@@ -194,6 +194,7 @@ Public Class PageTests
             Dim lines() As String = File.ReadAllLines(log)
             Assert.Equal("earlier", lines(0))
             Assert.Contains(lines, Function(line) line.Contains(vbTab & "UpdateAccessSiteKey()" & vbTab))
+            Assert.Single(lines, Function(line) line.Contains(vbTab & "SelectTotalsAccess()" & vbTab))
         End Using
     End Sub
 
