@@ -143,7 +143,7 @@ Module utility
             values = Convert.ToString(HTTP_ACCEPT_LANGUAGE)
             datalist = values.Split(",")
             If datalist.Length > 0 Then
-                values = datalist(0)
+                values = LCase(datalist(0).Split(";")(0))
                 Select Case values
                     Case "af"
                         values = "Afrikaans"

@@ -264,17 +264,17 @@ Module utility
             Dim sText As String = Convert.ToString(HTTP_ACCEPT_LANGUAGE)
 
 
-            ' Only the first comma-separated entry is used. Quality weights are not parsed, so an
-            ' entry such as "en;q=0.9" or one with a leading space matches no Case.
+            ' Only the first comma-separated entry is used, in lower case and without its quality
+            ' weight, so "en-US;q=0.9" gives "en-us". One with a leading space matches no Case.
             Dim sPeices() As String = sText.Split(","c)
 
             ' Split returns at least one element, so any non-empty text reaches the Select.
             If sPeices.Length > 0 Then
 
-                sReturn = sPeices(0)
+                sReturn = LCase(sPeices(0).Split(";"c)(0))
 
-                ' Matching needs the tag exactly as listed. Example: "en-us,en;q=0.5" gives
-                ' "en-us", which becomes "English-United States". A bare "en" gives "English".
+                ' Example: "en-US,en;q=0.5" gives "en-us", which becomes "English-United States".
+                ' A bare "en" gives "English".
                 Select Case sReturn
                     Case "af"
                         sReturn = "Afrikaans"

@@ -27,6 +27,8 @@ Public Class UtilityTests
 
     <Theory>
     <InlineData("fr-ca,fr;q=0.8", "French-Canada")>
+    <InlineData("en-US,en;q=0.5", "English-United States")>
+    <InlineData("de-ch;q=0.9,de", "German-Switzerland")>
     <InlineData("xx-yy", "Unknown")>
     <InlineData("", "Unknown")>
     Public Sub GetLanguage_NamesTheFirstTag(ByVal header As String, ByVal expected As String)
