@@ -22,6 +22,8 @@ Namespace Global.System.Data.OleDb
         Implements IDisposable
 
         Friend ReadOnly Inner As New SqliteConnection()
+        ' As in OLE DB, a reader left open keeps the connection busy until it is closed.
+        Friend Reader As SqliteDataReader
         Private ReadOnly ConnectionString As String
 
         Public Sub New(ByVal connectionString As String)
@@ -95,6 +97,9 @@ Namespace Global.System.Data.OleDb
         Public ReadOnly Parameters As New OleDbParameterCollection
 
         Friend Function Prepare() As SqliteCommand
+            If Connection.Reader IsNot Nothing AndAlso Not Connection.Reader.IsClosed Then
+                Throw New InvalidOperationException("There is already an open DataReader associated with this Connection which must be closed first.")
+            End If
             Dim cmd As SqliteCommand = Connection.Inner.CreateCommand()
             If CommandType = CommandType.StoredProcedure Then
                 Using siteKey As SqliteCommand = Connection.Inner.CreateCommand()
@@ -134,7 +139,8 @@ Namespace Global.System.Data.OleDb
         End Function
 
         Public Function ExecuteReader(ByVal behavior As CommandBehavior) As OleDbDataReader
-            Return New OleDbDataReader(Prepare().ExecuteReader(behavior))
+            Connection.Reader = Prepare().ExecuteReader(behavior)
+            Return New OleDbDataReader(Connection.Reader)
         End Function
 
         Public Sub Dispose() Implements IDisposable.Dispose
@@ -157,6 +163,10 @@ Namespace Global.System.Data.OleDb
         Public Function Read() As Boolean
             Return Inner.Read()
         End Function
+
+        Public Sub Close()
+            Inner.Close()
+        End Sub
 
         Default Public ReadOnly Property Item(ByVal name As String) As Object
             Get

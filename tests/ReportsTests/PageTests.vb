@@ -195,6 +195,8 @@ Public Class PageTests
             Assert.Equal("earlier", lines(0))
             Assert.Contains(lines, Function(line) line.Contains(vbTab & "UpdateAccessSiteKey()" & vbTab))
             Assert.Single(lines, Function(line) line.Contains(vbTab & "SelectTotalsAccess()" & vbTab))
+            Assert.Contains(lines, Function(line) line.Contains(vbTab & "PieChart()" & vbTab))
+            Assert.DoesNotContain(lines, Function(line) line.Contains("Object reference"))
         End Using
     End Sub
 

@@ -71,10 +71,13 @@ Public Class TrackDataTests
         AddHit(Database, 1, "10.0.0.2", 0)
         AddHit(Database, 2, "10.0.0.9", 3)
 
-        Dim totals As totals = New TrackData().SelectTotals()
+        Dim data As New TrackData()
+        Dim totals As totals = data.SelectTotals()
 
         Assert.Equal({"3", "2", "2", "1", Stamp(2).Substring(0, 10), Stamp(0).Substring(0, 10)},
                      {totals.hits, totals.unique, totals.today, totals.todayUnique, totals.since.Substring(0, 10), totals.todaySince.Substring(0, 10)})
+        ' The connection is free for the next query.
+        Assert.True(data.SelectTopX("browsers").Read())
     End Sub
 
     <Fact>

@@ -379,6 +379,9 @@ Public Class TrackData
         Catch ex As Exception
             functions.ErrorCatch("SelectTotalsAccess()", ex.Message, True)
         Finally
+            If Not (rst Is Nothing) Then
+                rst.Close()
+            End If
             DBCmd.Dispose()
         End Try
 
@@ -695,8 +698,8 @@ Public Class TrackData
 
         ' Select Data 
         Try
-            ' Only these five types load data. Any other type leaves DBData without tables, and
-            ' the failure at Tables(0) is caught below without being logged.
+            ' Only these five types load data. Any other type, or a failed SelectData, leaves DBData
+            ' without tables; the failure at Tables(0) is logged below and nothing is drawn.
             Select Case type
                 Case "browsers"
                     SelectData(type, DBData)
@@ -759,6 +762,8 @@ Public Class TrackData
             Next
 
         Catch ex As Exception
+            functions.ErrorCatch("PieChart()", ex.Message, True)
+            Exit Sub
         Finally
             DBData.Dispose()
         End Try
@@ -773,9 +778,9 @@ Public Class TrackData
             Dim Percentage As Double = CType(Math.Round(Convert.ToDouble(ValueArray(x)) / DataCount * 100, 1), Double)
 
             ' Format the percentage value with a decimal point and a percent sign
-            Dim PercentageValue As String = Convert.ToString(IIf(Percentage < 0.1, ">0.1", Percentage))
+            Dim PercentageValue As String = Convert.ToString(IIf(Percentage < 0.1, "<0.1", Percentage))
             ' The check looks for "." as the decimal separator. Examples: 5 gives "05.0%", 12.3
-            ' gives "12.3%", 100 gives "100.0%", and a share that rounds to 0.0 gives ">0.1%".
+            ' gives "12.3%", 100 gives "100.0%", and a share that rounds to 0.0 gives "<0.1%".
             If PercentageValue.IndexOf(".") < 1 Then
                 ' Add a decimal place and a percent sign to the incoming number so all are conisistent
                 PercentageValue = (PercentageValue + ".0").PadLeft(4, "0"c) + "%"
@@ -799,12 +804,13 @@ Public Class TrackData
         Next
 
         ' Height of the chart based on the number of items
-        Dim highElement As Integer = LoopCount * 19
+        Dim highElement As Integer = Math.Max(LoopCount * 19, 155 + LoopCount * 10)
 
         ' Minimum values
         If highElement < 245 Then
             ' A height of 245 leaves room for the pie plus 10 legend lines from y = 140 at 10 px
-            ' each. Larger sets grow by 19 px per item, e.g. 20 rows give 19 * 19 = 361.
+            ' each. Larger sets keep room for every legend line, and grow by 19 px per item once
+            ' that is more, e.g. 20 rows give 19 * 19 = 361.
             highElement = 245
         End If
 
