@@ -4,8 +4,8 @@ Imports System
 Imports System.Data
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
-Imports System.io
-Imports System.text
+Imports System.IO
+Imports System.Text
 
 Imports ministatnet_reports.telbetix
 
@@ -53,14 +53,12 @@ Partial Class ctlBrowsers
 
     Private Sub BindData()
         Dim myTrackData As New TrackData
-        Dim myDS As Data.OleDb.OleDbDataReader
 
         Try
             'this should create the graph for this specific element
             myTrackData.PieChart(type)
             'this should fill the datagrid
-            myDS = myTrackData.SelectTopX(type)
-            dg.DataSource = myDS
+            dg.DataSource = myTrackData.SelectTopX(type)
 
             dg.DataBind()
 

@@ -4,8 +4,8 @@ Imports System
 Imports System.Data
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
-Imports System.io
-Imports System.text
+Imports System.IO
+Imports System.Text
 
 Imports ministatnet_reports.telbetix
 
@@ -53,7 +53,6 @@ Partial Class ctlHits
 
     Private Sub BindData()
         Dim myTrackData As New TrackData
-        Dim myDS As Data.OleDb.OleDbDataReader
 
         ' Unlike the browser and referrer controls, this draws a weekly bar chart instead of a pie
         ' chart.
@@ -61,8 +60,7 @@ Partial Class ctlHits
             'barchartdata for last 7 days
             myTrackData.BarChartTotalsWeek()
             'this should fill the datagrid
-            myDS = myTrackData.SelectTopX(type)
-            dg.DataSource = myDS
+            dg.DataSource = myTrackData.SelectTopX(type)
 
             dg.DataBind()
 

@@ -64,16 +64,16 @@ Public Class ctlPlatforms
     Private Sub BindData()
 
         'Load Data
-        Dim tlNet As New ministatnet_reports.telbetix.TrackData
+        Dim myTrackData As New ministatnet_reports.telbetix.TrackData
 
         'Get graph data
         Try
             ' If PieChart throws, the grid is never bound. The error is logged and the page still
             ' renders.
-            tlNet.PieChart(type)
+            myTrackData.PieChart(type)
 
             'Datagrid
-            dg.DataSource = tlNet.SelectTopX(type)
+            dg.DataSource = myTrackData.SelectTopX(type)
             dg.DataBind()
         Catch ex As Exception
             ErrorCatch("platforms.ascx", ex.Message, True)
@@ -81,8 +81,8 @@ Public Class ctlPlatforms
 
         'Dispose TrackData object
         Try
-            tlNet.Deinitialize()
-            tlNet = Nothing
+            myTrackData.Deinitialize()
+            myTrackData = Nothing
         Catch ex As Exception
             ErrorCatch("platforms.ascx.BindData()", ex.Message, True)
         End Try

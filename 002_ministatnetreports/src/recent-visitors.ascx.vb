@@ -43,16 +43,16 @@ Public Class ctlRecentVisitors
     ''' </summary>
     Private Sub BindData()
         'Load Data
-        Dim tlNet As New ministatnet_reports.telbetix.TrackData
+        Dim myTrackData As New ministatnet_reports.telbetix.TrackData
 
         'Datalist
-        dl.DataSource = tlNet.SelectTopX(type)
+        dl.DataSource = myTrackData.SelectTopX(type)
         dl.DataBind()
 
         'Dispose TrackData object
         Try
-            tlNet.Deinitialize()
-            tlNet = Nothing
+            myTrackData.Deinitialize()
+            myTrackData = Nothing
         Catch ex As Exception
             ErrorCatch("recent-visitors.ascx.BindData()", ex.Message, True)
         End Try

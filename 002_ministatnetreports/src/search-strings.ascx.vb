@@ -58,16 +58,16 @@ Public Class ctlSearchStrings
 
     Private Sub BindData()
         'Load Data
-        Dim tlNet As New ministatnet_reports.telbetix.TrackData
+        Dim myTrackData As New ministatnet_reports.telbetix.TrackData
 
         'Get graph data
         Try
             ' PieChart runs first. If it throws, SelectTopX is skipped, the grid stays unbound and
             ' the error is logged.
-            tlNet.PieChart(type)
+            myTrackData.PieChart(type)
 
             'Datagrid
-            dg.DataSource = tlNet.SelectTopX(type)
+            dg.DataSource = myTrackData.SelectTopX(type)
             dg.DataBind()
         Catch ex As Exception
             ErrorCatch("search-string.ascx.Page_Load()", ex.Message, True)
@@ -75,8 +75,8 @@ Public Class ctlSearchStrings
 
         'Dispose TrackData object
         Try
-            tlNet.Deinitialize()
-            tlNet = Nothing
+            myTrackData.Deinitialize()
+            myTrackData = Nothing
         Catch ex As Exception
             ErrorCatch("search-string.ascx.BindData()", ex.Message, True)
         End Try

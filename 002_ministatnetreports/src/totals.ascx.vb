@@ -47,12 +47,12 @@ Public Class ctlTotals
     ''' </summary>
     Private Sub BindData()
         'Load Data
-        Dim totalData As New ministatnet_reports.telbetix.totals
-        Dim tlNet As New ministatnet_reports.telbetix.TrackData
+        Dim totalData As ministatnet_reports.telbetix.totals
+        Dim myTrackData As New ministatnet_reports.telbetix.TrackData
 
         '*** Bind Totals
         'Get graph data
-        totalData = tlNet.SelectTotals
+        totalData = myTrackData.SelectTotals
 
         hits.Text = totalData.hits
         unique.Text = totalData.unique
@@ -63,8 +63,8 @@ Public Class ctlTotals
 
         'Dispose TrackData object
         Try
-            tlNet.Deinitialize()
-            tlNet = Nothing
+            myTrackData.Deinitialize()
+            myTrackData = Nothing
             totalData = Nothing
         Catch ex As Exception
             ErrorCatch("totals.ascx.BindData()", ex.Message, True)
