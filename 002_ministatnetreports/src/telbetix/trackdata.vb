@@ -73,7 +73,7 @@ Public Class TrackData
 
         Dim sReturn As String
 
-        If sDbtype = "0" Then
+        If sDbType = "0" Then
             Select Case type
         
                 Case "searchstrings"
@@ -136,7 +136,7 @@ Public Class TrackData
 
         Dim sReturn As String
 
-        If sDbtype = "0" Then
+        If sDbType = "0" Then
             Select Case type
                 Case "recentvisitors"
                     sReturn = "[" & site.DBDatabase & "].[dbo].[ministatnet_SelectRecentVisitorsX]"
@@ -204,7 +204,7 @@ Public Class TrackData
         Dim sSql As String 'Holds the SQL statement
         Dim DBCmd As New Data.OleDb.OleDbCommand
         Dim objdata As New Data.OleDb.OleDbDataAdapter
-        Dim strDbtype As String = site.DBType
+        Dim strDbType As String = site.DBType
 
         Try
             ' Error if no appropriate DBType value exists.
@@ -220,7 +220,7 @@ Public Class TrackData
 
                 ' SQL
                 DBCmd.CommandType = CommandType.StoredProcedure
-                DBCmd.CommandText = GetSql(type, strDbtype)
+                DBCmd.CommandText = GetSql(type, strDbType)
 
                 Dim paramSiteKey As New Data.OleDb.OleDbParameter("@pSiteKey", OleDb.OleDbType.Integer, 4)
                 paramSiteKey.Direction = ParameterDirection.Input
@@ -232,7 +232,7 @@ Public Class TrackData
             ElseIf strDbType = "1" Then
 
                 ' ACCESS
-                sSql = GetSql(type, strDbtype)
+                sSql = GetSql(type, strDbType)
 
                 DBCmd.CommandType = CommandType.Text
                 DBCmd.CommandText = sSql
@@ -265,7 +265,7 @@ Public Class TrackData
         Dim objdata As Data.OleDb.OleDbDataReader
         Dim DBCmd As New Data.OleDb.OleDbCommand
         Dim strDbType As String = site.DBType
-        Dim strsql As String = ""
+        Dim strSql As String = ""
 
         Try
             ' Error if no appropriate DBType value exists.
@@ -281,7 +281,7 @@ Public Class TrackData
 
                 ' SQL
                 DBCmd.CommandType = CommandType.StoredProcedure
-                DBCmd.CommandText = GetSqlX(type, strDbtype)
+                DBCmd.CommandText = GetSqlX(type, strDbType)
 
                 Dim paramSiteKey As New Data.OleDb.OleDbParameter("@pSiteKey", OleDb.OleDbType.Integer, 4)
                 paramSiteKey.Direction = ParameterDirection.Input
@@ -302,7 +302,7 @@ Public Class TrackData
             objdata = DBCmd.ExecuteReader(CommandBehavior.CloseConnection)
 
         Catch ex As Exception
-            functions.ErrorCatch("SelectTopX()", ex.Message & " Type= [" & type & "] SQL= [" & strsql & "]", True)
+            functions.ErrorCatch("SelectTopX()", ex.Message & " Type= [" & type & "] SQL= [" & strSql & "]", True)
         Finally
             DBCmd.Dispose()
         End Try
@@ -369,12 +369,12 @@ Public Class TrackData
 
             End If
 
-            objReturn.hits = Trim(Convert.ToString(paramHits))
-            objReturn.since = Trim(Convert.ToString(paramSince))
-            objReturn.today = Trim(Convert.ToString(paramToday))
-            objReturn.todaySince = Trim(Convert.ToString(paramTodaySince))
-            objReturn.todayUnique = Trim(Convert.ToString(paramTodayUnique))
-            objReturn.unique = Trim(Convert.ToString(paramUnique))
+            objReturn.hits = Trim(paramHits)
+            objReturn.since = Trim(paramSince)
+            objReturn.today = Trim(paramToday)
+            objReturn.todaySince = Trim(paramTodaySince)
+            objReturn.todayUnique = Trim(paramTodayUnique)
+            objReturn.unique = Trim(paramUnique)
 
         Catch ex As Exception
             functions.ErrorCatch("SelectTotalsAccess()", ex.Message, True)
@@ -404,19 +404,19 @@ Public Class TrackData
         ' OLE DB passes stored procedure parameters by position, so the order of these Add calls
         ' must match the procedure's parameter order. The output values can be read only after
         ' ExecuteNonQuery has run.
-        Dim paramHits As New Data.OleDb.OleDbParameter("@pHits", OleDb.OleDbType.integer, 4)
+        Dim paramHits As New Data.OleDb.OleDbParameter("@pHits", OleDb.OleDbType.Integer, 4)
         paramHits.Direction = ParameterDirection.Output
         DBCmd.Parameters.Add(paramHits)
 
-        Dim paramUnique As New Data.OleDb.OleDbParameter("@pUnique", OleDb.OleDbType.integer, 4)
+        Dim paramUnique As New Data.OleDb.OleDbParameter("@pUnique", OleDb.OleDbType.Integer, 4)
         paramUnique.Direction = ParameterDirection.Output
         DBCmd.Parameters.Add(paramUnique)
 
-        Dim paramToday As New Data.OleDb.OleDbParameter("@pToday", OleDb.OleDbType.integer, 4)
+        Dim paramToday As New Data.OleDb.OleDbParameter("@pToday", OleDb.OleDbType.Integer, 4)
         paramToday.Direction = ParameterDirection.Output
         DBCmd.Parameters.Add(paramToday)
 
-        Dim paramTodayUnique As New Data.OleDb.OleDbParameter("@pTodayUnique", OleDb.OleDbType.integer, 4)
+        Dim paramTodayUnique As New Data.OleDb.OleDbParameter("@pTodayUnique", OleDb.OleDbType.Integer, 4)
         paramTodayUnique.Direction = ParameterDirection.Output
         DBCmd.Parameters.Add(paramTodayUnique)
 
@@ -508,7 +508,7 @@ Public Class TrackData
                 objRow.Item(1) = Convert.ToInt16(0)
                 objRow.Item(2) = Convert.ToInt16(0)
                 If DBData.Tables(0).Rows.Count > 2 Then
-                    objRow.Item(3) = Convert.ToString("No Data")
+                    objRow.Item(3) = "No Data"
                 End If
 
 
@@ -555,7 +555,7 @@ Public Class TrackData
         Catch ex As Exception
             functions.ErrorCatch("BarChartTotalsWeek()", ex.Message, True)
         Finally
-            DBData.dispose()
+            DBData.Dispose()
         End Try
 
         ' Bitmap
@@ -565,13 +565,8 @@ Public Class TrackData
         Dim TextPoint As New PointF(435, 18)
         Dim DotPoint As New PointF(435 + 15, 18 + 1)
 
-        ' Create a new float object
-        Dim floatValue As Single = 0F
-        Dim floatCurrent As Single = 0F
         Dim encoderParams As EncoderParameters = New EncoderParameters()
-        Dim jpegEncoder As ImageCodecInfo() = ImageCodecInfo.GetImageEncoders()
-
-        Dim moveFactor As Integer = (LoopCount) * 19
+        Dim encoders As ImageCodecInfo() = ImageCodecInfo.GetImageEncoders()
 
         'Create new file from scratch
         Dim objGraphics As Graphics = Graphics.FromImage(objChartBMP)
@@ -587,8 +582,6 @@ Public Class TrackData
         ' Date labels sit 27 px above the bottom edge, under the bars, whose bottoms are always at
         ' 165 (200 - 35).
         Dim DateBasePoint As New PointF(10, intBmpHeight - 27)
-        Dim counterValue As Int32 = 0
-        Dim counterCycles As Int32 = 0
 
         For x = 0 To LoopCount
 
@@ -651,12 +644,12 @@ Public Class TrackData
         ' of 100 is the top of the JPEG encoder's 0 to 100 range.
         encoderParams.Param(0) = myEncoderParameter
 
-        ' Loop through the images and find the JPEG format
-        For y = 0 To jpegEncoder.Length - 1
+        ' Loop through the encoders and find the JPEG one
+        For y = 0 To encoders.Length - 1
             ' The encoder is matched by its FormatDescription. When no "JPEG" encoder is found, no
             ' file is written.
-            If (jpegEncoder(y).FormatDescription.Equals("JPEG")) Then
-                myImageCodecInfo = jpegEncoder(y)
+            If (encoders(y).FormatDescription.Equals("JPEG")) Then
+                myImageCodecInfo = encoders(y)
                 Exit For
             End If
         Next y
@@ -694,7 +687,6 @@ Public Class TrackData
 
         ' Result set details
         Dim rsType As String
-        Dim rsValue As String = "" 'Description of the current row
 
         ' Select Data 
         Try
@@ -735,7 +727,7 @@ Public Class TrackData
                 objRow.Item(0) = Convert.ToInt16(100)
                 ' The dummy row has a count of 100 out of a total of 100, so it fills the whole
                 ' circle in black and is labelled as a 0.00 % share.
-                objRow.Item(1) = Convert.ToString("No Data")
+                objRow.Item(1) = "No Data"
 
                 ' Add the new row to the DataTable's row collection.
                 DBData.Tables(0).Rows.Add(objRow)
@@ -753,8 +745,7 @@ Public Class TrackData
             For x = 0 To LoopCount
 
                 ValueArray(x) = System.Web.HttpUtility.UrlDecode(Convert.ToString(DBData.Tables(0).Rows(x).Item(0)))
-                rsValue = Convert.ToString(DBData.Tables(0).Rows(x).Item(1))
-                DescArray(x) = rsValue
+                DescArray(x) = Convert.ToString(DBData.Tables(0).Rows(x).Item(1))
 
                 ' Count total hits
                 DataCount += Convert.ToInt32(DBData.Tables(0).Rows(x).Item(0))
@@ -769,13 +760,10 @@ Public Class TrackData
         End Try
 
         ' Calculate percentages
-        Dim TotalArray As Double = 0
-        Dim Totalpercentage As Double = 0
-
         For x = 0 To LoopCount
 
             ' Calculate the percentage of the series item
-            Dim Percentage As Double = CType(Math.Round(Convert.ToDouble(ValueArray(x)) / DataCount * 100, 1), Double)
+            Dim Percentage As Double = Math.Round(Convert.ToDouble(ValueArray(x)) / DataCount * 100, 1)
 
             ' Format the percentage value with a decimal point and a percent sign
             Dim PercentageValue As String = Convert.ToString(IIf(Percentage < 0.1, "<0.1", Percentage))
@@ -797,9 +785,6 @@ Public Class TrackData
             ' The percentage is padded to 8 columns before the description, e.g. "05.0%   "
             ' followed by the name.
             DescArray(x) = PercentageValue.PadRight(5, " "c).PadRight(8, " "c) & DescArray(x)
-
-            ' Accumulate total percentage
-            Totalpercentage += CType(Percentage, Double)
 
         Next
 
@@ -827,9 +812,7 @@ Public Class TrackData
         ' Create Floats + encoding
         Dim sngProportion As Single = 0F
         Dim encoderParams As EncoderParameters = New EncoderParameters()
-        Dim jpegEncoder As ImageCodecInfo() = ImageCodecInfo.GetImageEncoders()
-
-        Dim moveFactor As Integer = (LoopCount) * 19
+        Dim encoders As ImageCodecInfo() = ImageCodecInfo.GetImageEncoders()
 
         'Create new file from scratch
         Dim objGraphics As Graphics = Graphics.FromImage(objChartBMP)
@@ -873,7 +856,6 @@ Public Class TrackData
         objGraphics.FillPie(New SolidBrush(Color.WhiteSmoke), 58, 1, Convert.ToInt32(121.8), Convert.ToInt32(121.8 + 0.7), 360, 360)
 
         ' Draw via standard coordinates
-        x = 0
         For x = 0 To LoopCount
 
             ' Calculate proportion
@@ -907,10 +889,10 @@ Public Class TrackData
         myEncoderParameter = New EncoderParameter(Encoder.Quality, 100L)
         encoderParams.Param(0) = myEncoderParameter
 
-        ' Loop through the images and find the JPEG format
-        For x = 0 To jpegEncoder.Length - 1
-            If (jpegEncoder(x).FormatDescription.Equals("JPEG")) Then
-                myImageCodecInfo = jpegEncoder(x)
+        ' Loop through the encoders and find the JPEG one
+        For x = 0 To encoders.Length - 1
+            If (encoders(x).FormatDescription.Equals("JPEG")) Then
+                myImageCodecInfo = encoders(x)
                 Exit For
             End If
         Next x
