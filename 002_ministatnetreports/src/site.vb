@@ -40,7 +40,7 @@ Public Class site
         Get
             ' Only the exact lowercase text "true" turns logging on. "True" or a missing key
             ' leaves it off.
-            Return Convert.ToBoolean(IIf(ConfigurationSettings.AppSettings("ministatnet.LogErrors") = "true", True, False))
+            Return ConfigurationSettings.AppSettings("ministatnet.LogErrors") = "true"
         End Get
     End Property
 
@@ -86,7 +86,7 @@ Public Class site
                         ' The provider setting is joined directly to the file path, so it must end
                         ' with the keyword that takes the path.
                         cs = sAccessProviderString & functions.GetRootPath() & sAccessMdbSourcePath
-                        cs = cs.Replace("\\", "\")
+                        cs = cs.Replace(functions.DOUBLEBACKSLASH, functions.SINGLEBACKSLASH)
                     Case Else
                         cs = ""
                         ' cs is cleared first, so the settings logged for this case are empty.
