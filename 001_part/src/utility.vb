@@ -26,7 +26,7 @@ Module utility
             values = values.Replace("ftp://", "")
             values = values.Replace("www.", "")
             datalist = values.Split("/")
-            Return (Convert.ToString(datalist(0)))
+            Return (datalist(0))
         Else
             Return ("")
         End If
@@ -61,7 +61,7 @@ Module utility
                                             values = datalist(k).Remove(0, 4)
                                             values = HttpUtility.UrlDecode(values)
                                             values = LCase(values)
-                                            Return ("'" & CStr(values).Replace("'", "''") & "'")
+                                            Return ("'" & values.Replace("'", "''") & "'")
                                         End If
                                     Next
                                 End If
@@ -77,7 +77,7 @@ Module utility
                                             values = datalist(k).Remove(0, 2)
                                             values = HttpUtility.UrlDecode(values)
                                             values = LCase(values)
-                                            Return ("'" & CStr(values).Replace("'", "''") & "'")
+                                            Return ("'" & values.Replace("'", "''") & "'")
                                         End If
                                     Next
                                 End If
@@ -93,7 +93,7 @@ Module utility
                                             values = datalist(k).Remove(0, 2)
                                             values = HttpUtility.UrlDecode(values)
                                             values = LCase(values)
-                                            Return ("'" & CStr(values).Replace("'", "''") & "'")
+                                            Return ("'" & values.Replace("'", "''") & "'")
                                         End If
                                     Next
                                 End If
@@ -109,7 +109,7 @@ Module utility
                                             values = datalist(k).Remove(0, 6)
                                             values = HttpUtility.UrlDecode(values)
                                             values = LCase(values)
-                                            Return ("'" & CStr(values).Replace("'", "''") & "'")
+                                            Return ("'" & values.Replace("'", "''") & "'")
                                         End If
                                     Next
                                 End If
