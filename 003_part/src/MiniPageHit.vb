@@ -4,11 +4,11 @@ Imports Microsoft.VisualBasic
 ''' Plain field holder; every string field defaults to empty except SiteKey.
 ''' </summary>
 Public Class MiniPageHit
-	Public IdKey as Integer = 0
+	Public IdKey As Integer = 0
 	''' <summary>
-	''' The integer literal is converted to String, so this starts as the text "0", not empty.
+	''' Starts as the text "0", not empty.
 	''' </summary>
-	Public SiteKey as String = 0
+	Public SiteKey As String = "0"
 	Public RawUrl As String = ""
 	Public RequestType As String = ""
     Public UrlReferrer As String = ""

@@ -1,9 +1,9 @@
 Public Class PageHit
 	Public IdKey As Integer = 0
 	''' <summary>
-	''' Converting integer zero makes a new hit's site key the text "0", not an empty string.
+	''' A new hit's site key is the text "0", not an empty string.
 	''' </summary>
-	Public SiteKey As String = CType(0, String)
+	Public SiteKey As String = "0"
 	Public RawUrl As String = ""
 	Public RequestType As String = ""
 	Public UrlReferrer As String = ""

@@ -31,14 +31,14 @@ Module utility
 
         ' The path is built even when bLogMessage is False. GetRootPath reads HttpContext.Current,
         ' so this needs a live request either way.
-        Dim sReturnPath As String = GetErrorPath()
+        Dim sFilePath As String = GetErrorPath()
 
         'only log the msg if you need it.
         If bLogMessage = True Then
             ' Opened before the Try, so if the constructor throws there is nothing to close and
             ' the exception goes to the caller. Append mode adds to an existing file or creates a
             ' new one.
-            Dim myWriter As IO.StreamWriter = New IO.StreamWriter(sReturnPath, True)
+            Dim myWriter As IO.StreamWriter = New IO.StreamWriter(sFilePath, True)
             Try
                 ' One line per call: local date and time in the current culture's format, then
                 ' "ministat", source and message, all tab-separated.
@@ -84,8 +84,8 @@ Module utility
             sText = sText.Replace("ftp://", "")
             sText = sText.Replace("www.", "")
 
-            Dim sPeices() As String = sText.Split("/"c)
-            Return Convert.ToString(sPeices(0))
+            Dim sPieces() As String = sText.Split("/"c)
+            Return sPieces(0)
         Else
             Return "Unknown"
         End If
@@ -110,46 +110,46 @@ Module utility
 
             ' Indexes run 0 to 12, but the loop stops at 11. A new engine needs an entry here, the
             ' loop bound raised, and a name added to one of the Case lists below.
-            Dim seachengine(12) As String
+            Dim searchengine(12) As String
 
-            seachengine(0) = "askjeeves"
-            seachengine(1) = "yahoo"
-            seachengine(2) = "search.msn"
-            seachengine(3) = "gigablast"
-            seachengine(4) = "altavista"
-            seachengine(5) = "teoma"
-            seachengine(6) = "alltheweb"
-            seachengine(7) = "google"
-            seachengine(8) = "search.netscape"
-            seachengine(9) = "lycos"
-            seachengine(10) = "hotbot"
-            seachengine(11) = "search.aol"
+            searchengine(0) = "askjeeves"
+            searchengine(1) = "yahoo"
+            searchengine(2) = "search.msn"
+            searchengine(3) = "gigablast"
+            searchengine(4) = "altavista"
+            searchengine(5) = "teoma"
+            searchengine(6) = "alltheweb"
+            searchengine(7) = "google"
+            searchengine(8) = "search.netscape"
+            searchengine(9) = "lycos"
+            searchengine(10) = "hotbot"
+            searchengine(11) = "search.aol"
 
             For i As Integer = 0 To 11
                 ' InStr returns the 1-based position or 0, and Convert.ToBoolean turns any
                 ' non-zero position into True. The first engine in array order whose name appears
                 ' anywhere in the lowered URL is tried first. If that engine's key is not found,
                 ' nothing is returned and the loop goes on to the next engine.
-                If Convert.ToBoolean(InStr(LCase(sSearch), seachengine(i), CompareMethod.Text)) Then
+                If Convert.ToBoolean(InStr(LCase(sSearch), searchengine(i), CompareMethod.Text)) Then
 
 
                     ' Every "?" piece is scanned, including the path before the query. A path
                     ' segment that happens to hold the key at the start of an "&" pair can also be
                     ' returned.
-                    Dim sTest() As String = sSearch.Split("?"c)
-                    Select Case seachengine(i)
+                    Dim sParts() As String = sSearch.Split("?"c)
+                    Select Case searchengine(i)
                         Case "askjeeves"
 
-                            For a As Integer = 0 To sTest.Length - 1
-                                If Convert.ToBoolean(InStr(sTest(a), "ask")) Then
-                                    Dim sTest2() As String = sTest(a).Split("&"c)
-                                    For b As Integer = 0 To sTest2.Length - 1
-                                        If InStr(sTest2(b), "ask=") = 1 Then
+                            For a As Integer = 0 To sParts.Length - 1
+                                If Convert.ToBoolean(InStr(sParts(a), "ask")) Then
+                                    Dim sPairs() As String = sParts(a).Split("&"c)
+                                    For b As Integer = 0 To sPairs.Length - 1
+                                        If InStr(sPairs(b), "ask=") = 1 Then
                                             ' The 4 is the length of "ask=".
-                                            Dim sData As String = sTest2(b).Remove(0, 4)
+                                            Dim sData As String = sPairs(b).Remove(0, 4)
                                             sData = HttpUtility.UrlDecode(sData)
                                             sData = LCase(sData)
-                                            Return sData.ToString
+                                            Return sData
 
                                         End If
 
@@ -158,17 +158,17 @@ Module utility
                             Next
 
                         Case "yahoo"
-                            For a As Integer = 0 To sTest.Length - 1
-                                If Convert.ToBoolean(InStr(sTest(a), "p=")) Then
-                                    Dim sTest2() As String = sTest(a).Split("&"c)
-                                    For b As Integer = 0 To sTest2.Length - 1
-                                        If InStr(sTest2(b), "p=") = 1 Then
+                            For a As Integer = 0 To sParts.Length - 1
+                                If Convert.ToBoolean(InStr(sParts(a), "p=")) Then
+                                    Dim sPairs() As String = sParts(a).Split("&"c)
+                                    For b As Integer = 0 To sPairs.Length - 1
+                                        If InStr(sPairs(b), "p=") = 1 Then
                                             ' The 2 is the length of "p=". Both values must change
                                             ' together.
-                                            Dim sData As String = sTest2(b).Remove(0, 2)
+                                            Dim sData As String = sPairs(b).Remove(0, 2)
                                             sData = HttpUtility.UrlDecode(sData)
                                             sData = LCase(sData)
-                                            Return sData.ToString
+                                            Return sData
                                         End If
 
                                     Next
@@ -176,23 +176,23 @@ Module utility
                             Next
                         Case "search.msn", "gigablast", "altavista", "teoma", "alltheweb", "google"
 
-                            For a As Integer = 0 To sTest.Length - 1
-                                If Convert.ToBoolean(InStr(sTest(a), "q=")) Then
-                                    Dim sTest2() As String = sTest(a).Split("&"c)
-                                    For b As Integer = 0 To sTest2.Length - 1
+                            For a As Integer = 0 To sParts.Length - 1
+                                If Convert.ToBoolean(InStr(sParts(a), "q=")) Then
+                                    Dim sPairs() As String = sParts(a).Split("&"c)
+                                    For b As Integer = 0 To sPairs.Length - 1
                                         ' The key must start the pair, so "aq=x" is skipped.
                                         ' Example: "google.com/search?q=red+shoes&hl=en" splits on
                                         ' "?" into the path and "q=red+shoes&hl=en". The "&" split
                                         ' gives "q=red+shoes", Remove(0, 2) leaves "red+shoes",
                                         ' and UrlDecode turns that into "red shoes".
-                                        If InStr(sTest2(b), "q=") = 1 Then
+                                        If InStr(sPairs(b), "q=") = 1 Then
                                             ' The 2 must equal the length of the "q=" key tested
                                             ' above. If the key changes, this count has to change
                                             ' with it.
-                                            Dim sData As String = sTest2(b).Remove(0, 2)
+                                            Dim sData As String = sPairs(b).Remove(0, 2)
                                             sData = HttpUtility.UrlDecode(sData)
                                             sData = LCase(sData)
-                                            Return sData.ToString
+                                            Return sData
                                         End If
 
                                     Next
@@ -200,15 +200,15 @@ Module utility
                             Next
                         Case "search.netscape", "lycos", "hotbot", "search.aol"
 
-                            For a As Integer = 0 To sTest.Length - 1
-                                If Convert.ToBoolean(InStr(sTest(a), "query=")) Then
-                                    Dim sTest2() As String = sTest(a).Split("&"c)
-                                    For b As Integer = 0 To sTest2.Length - 1
-                                        If InStr(sTest2(b), "query=") = 1 Then
-                                            Dim sData As String = sTest2(b).Remove(0, 6)
+                            For a As Integer = 0 To sParts.Length - 1
+                                If Convert.ToBoolean(InStr(sParts(a), "query=")) Then
+                                    Dim sPairs() As String = sParts(a).Split("&"c)
+                                    For b As Integer = 0 To sPairs.Length - 1
+                                        If InStr(sPairs(b), "query=") = 1 Then
+                                            Dim sData As String = sPairs(b).Remove(0, 6)
                                             sData = HttpUtility.UrlDecode(sData)
                                             sData = LCase(sData)
-                                            Return sData.ToString
+                                            Return sData
                                         End If
 
                                     Next
@@ -266,12 +266,12 @@ Module utility
 
             ' Only the first comma-separated entry is used, in lower case and without its quality
             ' weight, so "en-US;q=0.9" gives "en-us". One with a leading space matches no Case.
-            Dim sPeices() As String = sText.Split(","c)
+            Dim sPieces() As String = sText.Split(","c)
 
             ' Split returns at least one element, so any non-empty text reaches the Select.
-            If sPeices.Length > 0 Then
+            If sPieces.Length > 0 Then
 
-                sReturn = LCase(sPeices(0).Split(";"c)(0))
+                sReturn = LCase(sPieces(0).Split(";"c)(0))
 
                 ' Example: "en-US,en;q=0.5" gives "en-us", which becomes "English-United States".
                 ' A bare "en" gives "English".
